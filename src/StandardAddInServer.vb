@@ -39,10 +39,10 @@ Public Class StandardAddInServer
 
 
 		' Release objects.
-		Marshal.ReleaseComObject(m_ModelingEvents)
-		' Clearing the WithEvents field also detaches the handlers, so no event reaches a released
-		' object.
+		' Clearing the WithEvents field detaches the handlers, which a released object refuses.
+		Dim oModelingEvents As Inventor.ModelingEvents = m_ModelingEvents
 		m_ModelingEvents = Nothing
+		Marshal.ReleaseComObject(oModelingEvents)
 
 		Marshal.ReleaseComObject(m_inventorApplication)
 		m_inventorApplication = Nothing
@@ -104,8 +104,9 @@ Public Class StandardAddInServer
             subKey.SetValue(Nothing, "Feature Rename 1.4")
 
 		Catch ex As Exception
-			' A failed registration only raises an assertion and is not rethrown.
+			' Rethrown, so regasm reports the failure.
 			Trace.Assert(False)
+			Throw
 
 		Finally
 			If subKey IsNot Nothing Then
